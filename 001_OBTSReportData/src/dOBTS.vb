@@ -358,7 +358,7 @@ Public Class dOBTS
     ''' <summary>
     ''' Returns every stored record in key order; an empty table gives an empty list.
     ''' </summary>
-    Public Function LoadList() As ObtsRecordList
+    Public Function LoadList() As cOBTSs
         Try
             Using cmd As Database.DataCommand = NewSqlCommand(_loadOBTS)
                 Using reader As Database.DataReader = cmd.ExecuteReader
@@ -787,8 +787,8 @@ Public Class dOBTS
     ''' <summary>
     ''' Builds one item per row, in the reader's order.
     ''' </summary>
-    Private Function DataReaderToOBTSs(reader As Database.DataReader) As ObtsRecordList
-        Dim tobts As ObtsRecordList = New ObtsRecordList
+    Private Function DataReaderToOBTSs(reader As Database.DataReader) As cOBTSs
+        Dim tobts As cOBTSs = New cOBTSs
         Dim item As cOBTS = Nothing
 
         Try

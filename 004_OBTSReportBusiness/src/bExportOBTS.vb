@@ -821,7 +821,7 @@ Public Class bExportOBTS
         sb.Append(prosecutorChargeLevelValue & "|")
 
         ' Prosecutor Charge Degree (1 char) – Numeric:
-        fieldValue = FormatFieldNoPad(row(39), 1)
+        fieldValue = FormatFieldNoPad(prow(39), 1)
         sb.Append(fieldValue & "|")
 
         ' Prosecutor General Offense Character (1 char) – Alphabetic:

@@ -1,0 +1,12 @@
+#!/usr/bin/env bash
+# Builds and starts the program under Mono; with no X display it starts Xvfb on :99.
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build OBTSReport.sln -nologo -v q
+if [ -z "${DISPLAY:-}" ]; then
+  Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &
+  export DISPLAY=:99
+  sleep 1
+fi
+cd 002_WinOBTSReport/src/bin/Debug/net48
+MONO_IOMAP=all exec mono WinOBTSReport.exe
