@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds and starts the program under Mono; with no X display it starts Xvfb on :99.
+# Builds and starts the SQL Server stand-in (port 14330), then the program under Mono; with no X display it starts Xvfb on :99.
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build OBTSReport.sln -nologo -v q
@@ -8,5 +8,7 @@ if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:99
   sleep 1
 fi
+server=$(stubs/SqlServer/start 14330 stubs/SqlServer/OBTS.db)
+trap 'kill $server' EXIT
 cd 002_WinOBTSReport/src/bin/Debug/net48
-MONO_IOMAP=all exec mono WinOBTSReport.exe
+MONO_IOMAP=all mono WinOBTSReport.exe

@@ -4,6 +4,9 @@ set -uo pipefail
 cd "$(dirname "$0")"
 dotnet build OBTSReport.sln -nologo -v q || exit 1
 export MONO_IOMAP=all
+db=$(mktemp -u /tmp/obts-test-XXXXXX.db)
+server=$(stubs/SqlServer/start 14331 "$db") || { echo "the SQL Server stand-in did not start"; exit 1; }
+trap 'kill $server; rm -f "$db"' EXIT
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 mono "$runner" tests/OBTSReport.Tests/bin/Debug/net48/OBTSReport.Tests.dll -xml TestResults.xml
 rc=$?
