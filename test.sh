@@ -8,7 +8,7 @@ db=$(mktemp -u /tmp/obts-test-XXXXXX.db)
 server=$(stubs/SqlServer/start 14331 "$db") || { echo "the SQL Server stand-in did not start"; exit 1; }
 trap 'kill $server; rm -f "$db"' EXIT
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
-mono "$runner" tests/OBTSReport.Tests/bin/Debug/net48/OBTSReport.Tests.dll -xml TestResults.xml
+mono "$runner" tests/OBTSReport.Tests/bin/Debug/net48/OBTSReport.Tests.dll tests/ImageManipulation.Tests/bin/Debug/net48/ImageManipulation.Tests.dll -xml TestResults.xml
 rc=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as ET

@@ -1007,7 +1007,7 @@ namespace FENRIZA.Shared.ImageManipulation
 				case PageSide.BOTTOM:
 					rec.X = 0;
 					rec.Y = 0;
-					rec.Width = (AddWhiteSpace) ? workRec.Width : 0;
+					rec.Width = workRec.Width;
 					if (PreserveOriginalImageDimensions)
 						rec.Height = (AddWhiteSpace) ? ImageToReceiveAnnotation.Height - workRec.Height : ImageToReceiveAnnotation.Height;
 					else
@@ -1020,6 +1020,7 @@ namespace FENRIZA.Shared.ImageManipulation
 						rec.Width = (AddWhiteSpace) ? ImageToReceiveAnnotation.Width - workRec.Width : ImageToReceiveAnnotation.Width;
 					else
 						rec.Width = ImageToReceiveAnnotation.Width;
+					rec.Height = workRec.Height;
 					break;
 				case PageSide.RIGHT:
 					rec.X = 0;
