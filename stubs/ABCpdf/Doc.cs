@@ -18,6 +18,8 @@ namespace WebSupergoo.ABCpdf11
 	{
 		private PdfDocument _pdf = new PdfDocument();
 		private int _pageNumber;
+		// The PDF as last read or saved; null once the document has changed since.
+		private byte[] _saved;
 
 		static Doc()
 		{
@@ -59,7 +61,11 @@ namespace WebSupergoo.ABCpdf11
 				var box = CurrentPage.MediaBox;
 				var rect = new XRect();
 				rect.String = string.Join(" ", new[] { box.X1, box.Y1, box.X2, box.Y2 }.Select(v => v.ToString(System.Globalization.CultureInfo.InvariantCulture)));
-				rect.Changed = r => CurrentPage.MediaBox = new PdfRectangle(new XPoint(r.Left, r.Bottom), new XPoint(r.Right, r.Top));
+				rect.Changed = r =>
+				{
+					CurrentPage.MediaBox = new PdfRectangle(new XPoint(r.Left, r.Bottom), new XPoint(r.Right, r.Top));
+					_saved = null;
+				};
 				return rect;
 			}
 		}
@@ -68,6 +74,7 @@ namespace WebSupergoo.ABCpdf11
 		{
 			_pdf = PdfReader.Open(new MemoryStream(data), PdfDocumentOpenMode.Modify);
 			_pageNumber = _pdf.PageCount > 0 ? 1 : 0;
+			_saved = data;
 		}
 
 		/// <summary>Adds a page of the current page's size (Letter when there is none) and makes it current.</summary>
@@ -75,6 +82,7 @@ namespace WebSupergoo.ABCpdf11
 		{
 			var size = _pageNumber > 0 ? MediaBox : new XRect { String = "0 0 612 792" };
 			var page = _pdf.AddPage();
+			_saved = null;
 			page.MediaBox = new PdfRectangle(new XPoint(0, 0), new XPoint(size.Width, size.Height));
 			_pageNumber = _pdf.PageCount;
 			return _pageNumber;
@@ -134,7 +142,7 @@ namespace WebSupergoo.ABCpdf11
 		{
 			var box = source._pdf.Pages[page - 1].MediaBox;
 			sourceRect = sourceRect ?? new XRect { Left = box.X1, Bottom = box.Y1, Right = box.X2, Top = box.Y2 };
-			using (var form = XPdfForm.FromStream(new MemoryStream(source.GetData())))
+			using (var form = XPdfForm.FromStream(new MemoryStream(source._saved ?? source.GetData())))
 			{
 				form.PageNumber = page;
 				double sx = Rect.Width / sourceRect.Width, sy = Rect.Height / sourceRect.Height;
@@ -156,6 +164,7 @@ namespace WebSupergoo.ABCpdf11
 			_pdf.Dispose();
 			_pdf = PdfReader.Open(new MemoryStream(data), PdfDocumentOpenMode.Modify);
 			_pageNumber = pageNumber;
+			_saved = data;
 			return data;
 		}
 
@@ -187,6 +196,7 @@ namespace WebSupergoo.ABCpdf11
 				gfx.MultiplyTransform(new XMatrix(t.A, -t.B, -t.C, t.D, t.E, height - t.F), XMatrixOrder.Prepend);
 				draw(gfx);
 			}
+			_saved = null;
 		}
 
 		private class DejaVuFontResolver : IFontResolver

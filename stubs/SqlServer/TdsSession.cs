@@ -1,6 +1,5 @@
 // Part of the SQL Server stand-in: one client connection speaking TDS 7.4 (MS-TDS).
 using System.Net.Sockets;
-using System.Numerics;
 using System.Text;
 
 namespace SqlServerStandIn;
@@ -8,7 +7,6 @@ namespace SqlServerStandIn;
 public sealed class TdsSession
 {
     private const byte DoneMore = 0x01, DoneError = 0x02, DoneCount = 0x10, DoneAttn = 0x20;
-    private static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
     private readonly TcpClient _client;
     private readonly NetworkStream _stream;
     private readonly SqlEngine _engine;
@@ -131,7 +129,7 @@ public sealed class TdsSession
         string database = ReadLoginString(login, 68) is { Length: > 0 } db ? db : "master";
         var w = Writer();
         EnvChange(w, 1, Str(database), Str("master"));
-        EnvChange(w, 7, Collation, Array.Empty<byte>());
+        EnvChange(w, 7, TdsTypes.Collation, Array.Empty<byte>());
         if (requested >= 512 && requested <= 32767) _packetSize = requested;
         EnvChange(w, 4, Str(_packetSize.ToString()), Str(_packetSize.ToString()));
         byte[] prog = Encoding.Unicode.GetBytes("SQL Server stand-in");

@@ -7,7 +7,8 @@ namespace SqlServerStandIn;
 public static class TdsTypes
 {
     private static readonly DateTime BaseDate = new(1900, 1, 1);
-    private static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
+    /// <summary>Latin1_General_CI_AS, for the login and for every nvarchar column.</summary>
+    public static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
 
     /// <summary>
     /// Reads one parameter's TYPE_INFO and value; NULL reads as null.
