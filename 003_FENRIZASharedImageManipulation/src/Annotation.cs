@@ -1074,6 +1074,7 @@ namespace FENRIZA.Shared.ImageManipulation
 						rec.Width = (AddWhiteSpace) ? ImageToReceiveAnnotation.Width - workRec.Width : ImageToReceiveAnnotation.Width;
 					else
 						rec.Width = ImageToReceiveAnnotation.Width - workRec.Width;
+					rec.Height = workRec.Height;
 					break;
 				case PageSide.RIGHT:
 					rec.X = 0;

@@ -81,10 +81,12 @@ public class RasterTests
 		}
 	}
 
-	[Fact]
-	public void RemovingGivesThePageBackWithoutTheStrip()
+	[Theory]
+	[InlineData(PageSide.TOP)]
+	[InlineData(PageSide.LEFT)]
+	public void RemovingGivesThePageBackWithoutTheStrip(PageSide side)
 	{
-		var settings = Pages.Settings("Anno_PreserveOriginalImageDimensions", "false");
+		var settings = Pages.Settings("Anno_PreserveOriginalImageDimensions", "false", "Anno_PageSideToApplyAnnotation", side.ToString());
 		byte[] annotated;
 		using (var annotation = new Annotation(Pages.FramedPage(), settings))
 			annotated = annotation.ApplyAnnotation();
@@ -94,7 +96,9 @@ public class RasterTests
 		{
 			Assert.Equal(new Size(Pages.Width, Pages.Height), result.Size);
 			Assert.Equal(0, Pages.DarkShare(result, new Rectangle(0, 0, Pages.Width, 190)));
+			Assert.Equal(0, Pages.DarkShare(result, new Rectangle(0, 0, 190, Pages.Height)));
 			Assert.True(Pages.IsDark(result, 200, Pages.Height / 2));
+			Assert.True(Pages.IsDark(result, Pages.Width / 2, 200));
 		}
 	}
 
