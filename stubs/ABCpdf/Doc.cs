@@ -137,12 +137,24 @@ namespace WebSupergoo.ABCpdf11
 				Draw(gfx => gfx.DrawImage(image, Rect.Left, -Rect.Top, Rect.Width, Rect.Height));
 		}
 
-		/// <summary>Draws the part sourceRect (the whole page when null) of another document's page into Rect.</summary>
+		/// <summary>Draws the part sourceRect (the whole page when null) of another document's page, unturned by its /Rotate, into Rect.</summary>
 		public void AddImageDoc(Doc source, int page, XRect sourceRect)
 		{
 			var box = source._pdf.Pages[page - 1].MediaBox;
 			sourceRect = sourceRect ?? new XRect { Left = box.X1, Bottom = box.Y1, Right = box.X2, Top = box.Y2 };
-			using (var form = XPdfForm.FromStream(new MemoryStream(source._saved ?? source.GetData())))
+			byte[] data = source._saved ?? source.GetData();
+			if (source.GetInfoInt(page, "/Rotate") != 0)
+			{
+				// The page's content is drawn as it stands, not turned by /Rotate as a reader (and PDFsharp's form) shows it.
+				using (var unturned = PdfReader.Open(new MemoryStream(data), PdfDocumentOpenMode.Modify))
+				{
+					unturned.Pages[page - 1].Elements.Remove("/Rotate");
+					var stream = new MemoryStream();
+					unturned.Save(stream, false);
+					data = stream.ToArray();
+				}
+			}
+			using (var form = XPdfForm.FromStream(new MemoryStream(data)))
 			{
 				form.PageNumber = page;
 				double sx = Rect.Width / sourceRect.Width, sy = Rect.Height / sourceRect.Height;

@@ -71,6 +71,40 @@ public static class Pages
 		}
 	}
 
+	/// <summary>
+	/// A three-page Letter PDF, each page with a top, a body and a bottom line. Page 2 is drawn
+	/// sideways on a landscape page that carries /Rotate, so that a reader shows it upright.
+	/// </summary>
+	public static byte[] PdfWithATurnedPage(int rotate)
+	{
+		using (var doc = new Doc())
+		{
+			for (int i = 1; i <= 3; i++)
+			{
+				doc.AddPage();
+				doc.MediaBox.String = i == 2 ? "0 0 792 612" : "0 0 612 792";
+				doc.Transform.Reset();
+				if (i == 2)
+				{
+					doc.Transform.Rotate(rotate, 0, 0);
+					doc.Transform.Translate(rotate == 90 ? 792 : 0, rotate == 90 ? 0 : 612);
+				}
+				foreach (var line in new[] { (700, "Top line "), (380, "Body "), (40, "Bottom line ") })
+				{
+					doc.Rect.String = "72 " + line.Item1 + " 540 " + (line.Item1 + 40);
+					doc.AddHtml("<font face=\"DejaVu Sans\" pointsize=\"20\">" + line.Item2 + i + "</font>");
+				}
+			}
+			using (var turned = PdfSharp.Pdf.IO.PdfReader.Open(new MemoryStream(doc.GetData()), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify))
+			{
+				turned.Pages[1].Elements.SetInteger("/Rotate", rotate);
+				var stream = new MemoryStream();
+				turned.Save(stream);
+				return stream.ToArray();
+			}
+		}
+	}
+
 	/// <summary>The text of one page, as a PDF reader (poppler's pdftotext) reads it.</summary>
 	public static string PdfText(byte[] pdf, int page)
 	{

@@ -25,6 +25,21 @@ public class PdfTests
 		Assert.Contains("Body 2", Pages.PdfText(result, 2));
 	}
 
+	[Theory]
+	[InlineData(90)]
+	[InlineData(270)]
+	public void APageTurnedByRotateIsStampedUprightAsAReaderShowsIt(int rotate)
+	{
+		byte[] result = Annotate(Pages.PdfWithATurnedPage(rotate), "Anno_IsPDF", "true", "Anno_Text", "FILED");
+
+		for (int page = 1; page <= 3; page++)
+		{
+			string text = Pages.PdfText(result, page);
+			int stamp = text.IndexOf("FILED"), top = text.IndexOf("Top line " + page), body = text.IndexOf("Body " + page), bottom = text.IndexOf("Bottom line " + page);
+			Assert.True(stamp >= 0 && stamp < top && top < body && body < bottom, text);
+		}
+	}
+
 	[Fact]
 	public void TheMarginIsAddedAndTakenOffAgain()
 	{
