@@ -108,8 +108,12 @@ Public Class frmExport
     Private Sub btnExportLater_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExportLater.Click
         Try
 
-            ' The export runs only when the timer dialog returns OK, using the range passed in
-            ' here.
+            ' The export runs only when the range is valid and the timer dialog returns OK, using
+            ' the range passed in here. As in Export Now, the buttons stay disabled until it ends.
+            btnExportLater.Enabled = False
+            btnExportNow.Enabled = False
+            btnClose.Enabled = False
+            If Not ValidFormInput() Then Exit Sub
             Using ofrmTimer As New frmTimer
                 ofrmTimer.FromDateRange = ptdFromDateRange.Value
                 ofrmTimer.ThruDateRange = ptdThruDateRange.Value
@@ -122,6 +126,10 @@ Public Class frmExport
 
         Catch ex As Exception
             ShowError(ex)
+        Finally
+            btnExportLater.Enabled = True
+            btnExportNow.Enabled = True
+            btnClose.Enabled = True
         End Try
     End Sub
     Private Sub btnExportNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExportNow.Click

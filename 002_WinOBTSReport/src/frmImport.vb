@@ -63,6 +63,7 @@ Public Class frmImport
             ' leaves it empty.
             bOBTSPreValidate.ClearOBTSPreValidate()
             lblStatus.Text = "Processing..."
+            lblStatus.Visible = True
             ' The load runs on the UI thread, so the status strip only repaints "Processing..."
             ' when refreshed here.
             sstImport.Refresh()

@@ -165,6 +165,12 @@ Public Class frmTimer
         dtpExportDate.Value = DateAndTime.Now
         dtpExportTime.Value = DateAndTime.Now
     End Sub
+    Private Sub frmTimer_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ' The timer is shared, so a closed dialog stops it and takes its Tick handler off, however
+        ' it was closed.
+        exportTimer.Stop()
+        RemoveHandler exportTimer.Tick, AddressOf TimerEventProcessor
+    End Sub
 #End Region
 
 End Class
