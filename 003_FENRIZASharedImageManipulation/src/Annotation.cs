@@ -158,7 +158,7 @@ namespace FENRIZA.Shared.ImageManipulation
 				_whiteheight = (int)(heightRatio * 300m);
 				// Font scale is the ratio between the original and target vertical DPI. A 600 DPI
 				// scan gives 600 / 300 = 2, so a 12 pt font is drawn at 24 pt.
-				fontAdjustment = (decimal)(OriginalVerticalDPI > TargetVerticalDPI ? OriginalVerticalDPI / TargetVerticalDPI : TargetVerticalDPI / OriginalVerticalDPI);
+				fontAdjustment = OriginalVerticalDPI > TargetVerticalDPI ? (decimal)OriginalVerticalDPI / TargetVerticalDPI : (decimal)TargetVerticalDPI / OriginalVerticalDPI;
 			}
 			// set up a new bitmap that we'll create graphically from the original
 			this.ImageToReceiveAnnotation = new Bitmap(_whitespace, _whiteheight);
@@ -219,7 +219,7 @@ namespace FENRIZA.Shared.ImageManipulation
 			using (MemoryStream ms = new MemoryStream())
 			{
 				annotationimage.Save(ms, annotationimage.RawFormat);
-				AnnotationImage = System.Drawing.Image.FromStream(ms);
+				AnnotationImage = System.Drawing.Image.FromStream(new MemoryStream(ms.ToArray()));
 			}
 			this.AnnotationImagePosition = loc;
 		}
@@ -809,9 +809,11 @@ namespace FENRIZA.Shared.ImageManipulation
 										TiffBitmapEncoder encoder = new TiffBitmapEncoder();
 										encoder.Compression = TiffCompressOption.Ccitt4;
 										encoder.Frames.Add(BitmapFrame.Create(image));
-										encoder.Save(s1);
-										s1.Position = 0;
-										outputbytes = s1.ToArray();
+										using (MemoryStream s2 = new MemoryStream())
+										{
+											encoder.Save(s2);
+											outputbytes = s2.ToArray();
+										}
 										savedWithTiffEncoder = true;
 									}
 								}
@@ -965,12 +967,13 @@ namespace FENRIZA.Shared.ImageManipulation
 				else
 				{
 					Rectangle annoOnly = new Rectangle(new Point(0, 0), new Size(0, 0));
+					annotationHeight_DPI = DPIToAdd();
 					SetWorkingRec(out annoOnly, annotationHeight_DPI);
-					// REMOVE makes both brushes transparent. Mode stays REMOVE for this instance
-					// afterwards.
+					// REMOVE makes the background brush white and the text brush transparent. Mode
+					// stays REMOVE for this instance afterwards.
 					Mode = AnnotationMode.REMOVE;
-					// With no margin, the page is redrawn through the normal stamping path with
-					// transparent text.
+					// With no margin, the page is redrawn through the normal stamping path, with
+					// the strip painted white over the text.
 					temp = ApplyTextAndImage(ImageToReceiveAnnotation, annoOnly, out haserrors) as Bitmap;
 				}
 
@@ -1112,7 +1115,7 @@ namespace FENRIZA.Shared.ImageManipulation
 			}
 			else
 			{
-				userBrush = Brushes.Transparent;
+				userBrush = Brushes.White;
 			}
 			return userBrush;
 		}
@@ -1356,6 +1359,7 @@ namespace FENRIZA.Shared.ImageManipulation
 
 						}
 					}
+					f.Dispose();
 
 					decimal ratio = 0;
 					int imageHeight = 0;
@@ -1727,11 +1731,11 @@ namespace FENRIZA.Shared.ImageManipulation
 			int testFontSize = 0;
 			using (Graphics g = Graphics.FromImage(ImageToReceiveAnnotation))
 			{
-				Font newFont = new Font(AnnotationFontName, fontSize, FontStyle.Bold, GraphicsUnit.Point);
 				// Line height is measured on "dd" at the scaled font. Each line gets 4 px extra,
 				// and the strip is the larger of text and logo height plus 1. For example, a 50 px
 				// line over 2 lines gives (50 + 4) × 2 + 1 = 109.
-				testFontSize = (int)g.MeasureString("dd", newFont).Height;
+				using (Font newFont = new Font(AnnotationFontName, fontSize, FontStyle.Bold, GraphicsUnit.Point))
+					testFontSize = (int)g.MeasureString("dd", newFont).Height;
 			}
 
 			textBlockHeight = (testFontSize + 4) * AnnotationText.Count;

@@ -81,12 +81,15 @@ public class RasterTests
 		}
 	}
 
+	/// <summary>Without white space the text lies on the page, and removing it whites it out.</summary>
 	[Theory]
-	[InlineData(PageSide.TOP)]
-	[InlineData(PageSide.LEFT)]
-	public void RemovingGivesThePageBackWithoutTheStrip(PageSide side)
+	[InlineData(PageSide.TOP, true)]
+	[InlineData(PageSide.LEFT, true)]
+	[InlineData(PageSide.TOP, false)]
+	public void RemovingGivesThePageBackWithoutTheStrip(PageSide side, bool whiteSpace)
 	{
-		var settings = Pages.Settings("Anno_PreserveOriginalImageDimensions", "false", "Anno_PageSideToApplyAnnotation", side.ToString());
+		var settings = Pages.Settings("Anno_PreserveOriginalImageDimensions", "false", "Anno_PageSideToApplyAnnotation", side.ToString(),
+			"Anno_AddWhiteSpace", whiteSpace.ToString(), "Anno_YLoc", "20");
 		byte[] annotated;
 		using (var annotation = new Annotation(Pages.FramedPage(), settings))
 			annotated = annotation.ApplyAnnotation();
