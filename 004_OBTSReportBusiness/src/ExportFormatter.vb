@@ -174,13 +174,13 @@ Public Class ExportFormatter
                 dWholeYears = Math.Truncate(dDays / 365.25)
                 dDays = dDays - dWholeYears * 365.25
                 dDays = Math.Round(dDays)
-                If dWholeMonths > 999.0 OrElse
+                ' Any months are now in the day count, so they are derived again from it.
+                If dWholeMonths > 0 OrElse
                     dDays > 999.0 Then
 
                     dWholeMonths = Math.Truncate(dDays / 30.42)
                     dFract = (dDays / 30.42) - Math.Truncate(dDays / 30.42)
                     dDays = dDays - (dWholeMonths * 30.42)
-                    dDays = dDays + (dFract * 30.42)
                     dDays = Math.Truncate(dDays)
                 End If
             End If

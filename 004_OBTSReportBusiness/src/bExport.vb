@@ -87,7 +87,7 @@ Public Class bExport
     End Sub
 
     Protected Sub CloseFile()
-        sw.Close()
+        sw?.Close()
     End Sub
 
     Protected Sub OpenLogFile()
@@ -99,6 +99,6 @@ Public Class bExport
     End Sub
 
     Protected Sub CloseLogFile()
-        logWriter.Close()
+        logWriter?.Close()
     End Sub
 End Class

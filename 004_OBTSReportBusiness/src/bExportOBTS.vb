@@ -253,6 +253,9 @@ Public Class bExportOBTS
 
         Catch ex As Exception
             success = False
+            ' What was written is kept: the export file and the log are closed if they were opened.
+            CloseFile()
+            CloseLogFile()
             ' The listener receives this message with the stack trace, then a second
             ' ErrorMessage from the Finally.
             RaiseEvent ErrorMessage(ex.Message & ControlChars.CrLf + ControlChars.CrLf & ex.StackTrace, "OBTS ExportData")
@@ -268,6 +271,7 @@ Public Class bExportOBTS
             End If
         End Try
 
+        Return success
     End Function
 
     ''' <summary>
@@ -540,7 +544,7 @@ Public Class bExportOBTS
             Throw
         Finally
             ' pad and justify fieldValue
-            Select Case psPaddingDir
+            Select Case sPadding
 
                 Case "R"
                     fieldValue = fieldValue.PadRight(piLen, cPadding)
@@ -717,7 +721,7 @@ Public Class bExportOBTS
         sb.Append(CDate(prow(19)).ToString("yyyyMMdd") & "|")
 
         ' Max Offense Date (8 chars) - Numeric:
-        sb.Append(CDate(prow(19)).ToString("yyyyMMdd") & "|")
+        sb.Append(CDate(prow(20)).ToString("yyyyMMdd") & "|")
 
         ' Date charged to Clerk – Clock-in (8 chars) - Numeric:
         sb.Append(CDate(prow(21)).ToString("yyyyMMdd") & "|")
@@ -986,7 +990,7 @@ Public Class bExportOBTS
         sb.Append(probationPrimaryLengthFieldValue & "|")
 
         ' Confinement Type (1 char) – Numeric:
-        sb.Append(FormatFieldNoPad(prow(81), 1))
+        sb.Append(FormatFieldNoPad(prow(81), 1) & "|")
 
         ' Maximum Confinement Secondary Length (15 chars) – Alphanumeric/special:
         Dim confineSecondaryYears As Decimal = prow(82)

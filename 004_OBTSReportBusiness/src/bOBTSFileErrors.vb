@@ -66,6 +66,7 @@ Public Class bOBTSFileErrors
             sw.Close()
             Return True
         Catch ex As Exception
+            sw?.Close()
             Throw
         End Try
     End Function

@@ -39,4 +39,18 @@ Public Class ExportRecordTests
         Assert.Equal("88888888", fields(14))
     End Sub
 
+    ''' <summary>
+    ''' Past 999 in a field the term is counted again from today's date; the years, months and
+    ''' days written still add up to it, within the rounding.
+    ''' </summary>
+    <Theory>
+    <InlineData(6, 1000)>
+    <InlineData(1200, 0)>
+    Public Sub ALongTermIsWrittenAsTheSameNumberOfDays(months As Integer, days As Integer)
+        Dim written = New cExportOBTS With {.OBTSMinConfinementMonths = months, .OBTSMinConfinementDays = days}.MinConfinementLength.PadLeft(9, "0"c)
+        Dim total = CInt(written.Substring(0, 3)) * 365.25 + CInt(written.Substring(3, 3)) * 30.42 + CInt(written.Substring(6, 3))
+
+        Assert.InRange(total, (Date.Today.AddMonths(months).AddDays(days) - Date.Today).TotalDays - 2, (Date.Today.AddMonths(months).AddDays(days) - Date.Today).TotalDays + 1)
+    End Sub
+
 End Class

@@ -17,7 +17,7 @@ Public Class ExportTests
         Dim export As New bExportOBTS("OBTS.2.0", folder, New Date(2020, 6, 1), New Date(2020, 6, 30), CourtTypeCodes, "03", False, "FL0030000", True, False)
         AddHandler export.ErrorMessage, Sub(message, text) errors.Add(message)
 
-        export.ExportData()
+        Assert.True(export.ExportData())
 
         Assert.Empty(errors)
         Dim lines = File.ReadAllLines(folder & "03_20200601_20200630.txt")
@@ -48,12 +48,29 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub AChargeThatFailsEndsTheRunAndKeepsWhatWasWritten()
+        Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(folder)
+        Execute("DELETE FROM tblOBTS")
+        Dim caseID = AddCase("CF", "2016CF000001")
+        Execute("INSERT INTO tblOBTS (CaseChargeID, RecordKey) VALUES (@p0, '1')", AddCharge(caseID, 1))
+        Dim failing = AddCharge(caseID, 2)
+        Execute("INSERT INTO tblOBTS (CaseChargeID, RecordKey) VALUES (@p0, '2')", failing)
+        ' a term that runs past the calendar's last year cannot be written
+        Execute("UPDATE tblCaseCharge SET OBTSMinConfinementYears = 9999 WHERE CaseChargeID = @p0", failing)
+
+        Assert.False(New bExportOBTS("OBTS.2.0", folder, New Date(2016, 1, 1), New Date(2016, 1, 1), CourtTypeCodes, "03", True, "", False, False).ExportData())
+
+        Assert.Equal(2, File.ReadAllLines(folder & "03_20160101_20160101.txt").Length)
+    End Sub
+
+    <Fact>
     Public Sub MissingExportQueryRaisesAnError()
         Dim errors As New List(Of String)
         Dim export As New bExportOBTS("NoSuchReport", Path.GetTempPath(), Date.Today, Date.Today, CourtTypeCodes, "03", True, "", False, False)
         AddHandler export.ErrorMessage, Sub(message, text) errors.Add(message)
 
-        export.ExportData()
+        Assert.False(export.ExportData())
 
         Assert.Contains("Errors Exporting OBTS.", errors)
     End Sub
