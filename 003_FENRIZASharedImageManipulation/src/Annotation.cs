@@ -1386,7 +1386,8 @@ namespace FENRIZA.Shared.ImageManipulation
 						g.DrawImage(textLines, rec);
 					}
 
-					if (AnnotationImage != null)
+					// Removal paints the strip white, so the logo is not drawn back onto it.
+					if (AnnotationImage != null && Mode == AnnotationMode.APPLY)
 					{
 						int offsetIm = GetImageOffset(working.Size, textLines.Size, imageRec);
 

@@ -81,27 +81,36 @@ public class RasterTests
 		}
 	}
 
-	/// <summary>Without white space the text lies on the page, and removing it whites it out.</summary>
+	/// <summary>Without white space the text and logo lie on the page, and removing them whites them out.</summary>
 	[Theory]
-	[InlineData(PageSide.TOP, true)]
-	[InlineData(PageSide.LEFT, true)]
-	[InlineData(PageSide.TOP, false)]
-	public void RemovingGivesThePageBackWithoutTheStrip(PageSide side, bool whiteSpace)
+	[InlineData(PageSide.TOP, true, false)]
+	[InlineData(PageSide.LEFT, true, false)]
+	[InlineData(PageSide.TOP, false, false)]
+	[InlineData(PageSide.TOP, false, true)]
+	public void RemovingGivesThePageBackWithoutTheStrip(PageSide side, bool whiteSpace, bool logo)
 	{
 		var settings = Pages.Settings("Anno_PreserveOriginalImageDimensions", "false", "Anno_PageSideToApplyAnnotation", side.ToString(),
 			"Anno_AddWhiteSpace", whiteSpace.ToString(), "Anno_YLoc", "20");
+		var logoImage = new Bitmap(60, 60);
+		using (var gfx = Graphics.FromImage(logoImage)) gfx.Clear(Color.Black);
 		byte[] annotated;
 		using (var annotation = new Annotation(Pages.FramedPage(), settings))
+		{
+			if (logo) annotation.AddImageToAnnotation(logoImage, ImageLocation.BEFORETEXT);
 			annotated = annotation.ApplyAnnotation();
+		}
 
 		using (var annotation = new Annotation(annotated, settings))
-		using (var result = Pages.Read(annotation.RemoveAnnotation()))
 		{
-			Assert.Equal(new Size(Pages.Width, Pages.Height), result.Size);
-			Assert.Equal(0, Pages.DarkShare(result, new Rectangle(0, 0, Pages.Width, 190)));
-			Assert.Equal(0, Pages.DarkShare(result, new Rectangle(0, 0, 190, Pages.Height)));
-			Assert.True(Pages.IsDark(result, 200, Pages.Height / 2));
-			Assert.True(Pages.IsDark(result, Pages.Width / 2, 200));
+			if (logo) annotation.AddImageToAnnotation(logoImage, ImageLocation.BEFORETEXT);
+			using (var result = Pages.Read(annotation.RemoveAnnotation()))
+			{
+				Assert.Equal(new Size(Pages.Width, Pages.Height), result.Size);
+				Assert.Equal(0, Pages.DarkShare(result, new Rectangle(0, 0, Pages.Width, 190)));
+				Assert.Equal(0, Pages.DarkShare(result, new Rectangle(0, 0, 190, Pages.Height)));
+				Assert.True(Pages.IsDark(result, 200, Pages.Height / 2));
+				Assert.True(Pages.IsDark(result, Pages.Width / 2, 200));
+			}
 		}
 	}
 
