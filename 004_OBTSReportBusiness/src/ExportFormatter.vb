@@ -179,7 +179,6 @@ Public Class ExportFormatter
                     dDays > 999.0 Then
 
                     dWholeMonths = Math.Truncate(dDays / 30.42)
-                    dFract = (dDays / 30.42) - Math.Truncate(dDays / 30.42)
                     dDays = dDays - (dWholeMonths * 30.42)
                     dDays = Math.Truncate(dDays)
                 End If

@@ -49,8 +49,9 @@ Public Class ExportRecordTests
     Public Sub ALongTermIsWrittenAsTheSameNumberOfDays(months As Integer, days As Integer)
         Dim written = New cExportOBTS With {.OBTSMinConfinementMonths = months, .OBTSMinConfinementDays = days}.MinConfinementLength.PadLeft(9, "0"c)
         Dim total = CInt(written.Substring(0, 3)) * 365.25 + CInt(written.Substring(3, 3)) * 30.42 + CInt(written.Substring(6, 3))
+        Dim expected = (Date.Today.AddMonths(months).AddDays(days) - Date.Today).TotalDays
 
-        Assert.InRange(total, (Date.Today.AddMonths(months).AddDays(days) - Date.Today).TotalDays - 2, (Date.Today.AddMonths(months).AddDays(days) - Date.Today).TotalDays + 1)
+        Assert.InRange(total, expected - 2, expected + 1)
     End Sub
 
 End Class
