@@ -10,5 +10,5 @@ if [ -z "${DISPLAY:-}" ]; then
 fi
 server=$(stubs/SqlServer/start 14330 stubs/SqlServer/OBTS.db)
 trap 'kill $server' EXIT
-cd 002_WinOBTSReport/src/bin/Debug/net48
+cd WinOBTSReport/src/bin/Debug/net48
 MONO_IOMAP=all mono WinOBTSReport.exe
