@@ -1,7 +1,7 @@
 Imports System.Text
 Imports System.Configuration
 Imports System.Data.SqlClient
-Imports FENRIZA.Shared.Dapper
+Imports Dapper
 Imports System.Text.RegularExpressions
 
 Public Class bExportOBTS
