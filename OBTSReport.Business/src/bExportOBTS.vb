@@ -310,7 +310,6 @@ Public Class bExportOBTS
             If Not data Is Nothing Then
                 If data.Count() > 0 Then
                     For Each row As cExportOBTS In data
-                        msRecord = String.Empty
                         ' The record text comes from cExportOBTS.ToString, one line per
                         ' returned row, each ending in CRLF. A charge may produce zero or
                         ' several lines.
@@ -332,8 +331,6 @@ Public Class bExportOBTS
     ''' Returns True for every row.
     ''' </summary>
     Protected Function VerifyRecord(ByVal prow As DataRow) As Boolean
-        Dim recordErrors As New StringBuilder
-
         Try
 
             Return True

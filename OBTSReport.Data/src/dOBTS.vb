@@ -373,48 +373,44 @@ Public Class dOBTS
 
     Public Function LoadData(fromDate As Date, thruDate As Date, courtTypeCodes As String, loadAuditQuery As String) As Boolean
         Try
-            Try
-                Dim audit As cAudit
+            Dim audit As cAudit
 
-                ' loadAuditQuery must return the ten column names read below and use @fromDate and
-                ' @thruDate. [CourtTypeCodes] is replaced only if the text contains it.
-                Using cmd As Database.DataCommand = NewSqlCommand(loadAuditQuery.Replace("[CourtTypeCodes]", courtTypeCodes))
-                    cmd.NewParameter.DateTimeParameter("@fromDate", fromDate)
-                    cmd.NewParameter.DateTimeParameter("@thruDate", thruDate.AddDays(1))
-                    Using reader As Database.DataReader = cmd.ExecuteReader()
-                        While reader.Read()
-                            audit = New cAudit
-                            audit.AuditID = reader.ReadInt64("AuditID")
-                            audit.SourceTableName = reader.ReadString("SourceTableName")
-                            audit.ParentTableName = reader.ReadString("ParentTableName")
-                            audit.SourceTableID = reader.ReadInt64("SourceTableID")
-                            audit.ParentTableID = reader.ReadInt64("ParentTableID")
-                            audit.Action = reader.ReadString("Action")
-                            audit.OldXml = reader.ReadString("OldXml")
-                            audit.NewXml = reader.ReadString("NewXml")
-                            audit.Obts = reader.ReadBoolean("Obts")
-                            audit.CreateDate = reader.ReadDateTime("CreateDate")
+            ' loadAuditQuery must return the ten column names read below and use @fromDate and
+            ' @thruDate. [CourtTypeCodes] is replaced only if the text contains it.
+            Using cmd As Database.DataCommand = NewSqlCommand(loadAuditQuery.Replace("[CourtTypeCodes]", courtTypeCodes))
+                cmd.NewParameter.DateTimeParameter("@fromDate", fromDate)
+                cmd.NewParameter.DateTimeParameter("@thruDate", thruDate.AddDays(1))
+                Using reader As Database.DataReader = cmd.ExecuteReader()
+                    While reader.Read()
+                        audit = New cAudit
+                        audit.AuditID = reader.ReadInt64("AuditID")
+                        audit.SourceTableName = reader.ReadString("SourceTableName")
+                        audit.ParentTableName = reader.ReadString("ParentTableName")
+                        audit.SourceTableID = reader.ReadInt64("SourceTableID")
+                        audit.ParentTableID = reader.ReadInt64("ParentTableID")
+                        audit.Action = reader.ReadString("Action")
+                        audit.OldXml = reader.ReadString("OldXml")
+                        audit.NewXml = reader.ReadString("NewXml")
+                        audit.Obts = reader.ReadBoolean("Obts")
+                        audit.CreateDate = reader.ReadDateTime("CreateDate")
 
-                            ' Only the source table name and ID drive routing; the other audit
-                            ' fields are filled but not read again in this method.
-                            Select Case audit.SourceTableName.ToUpper
-                                Case "TBLCASE" : AddOBTSByCaseID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                                Case "TBLCASECHARGE" : AddOBTSByCaseChargeID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                                Case "TBLCASEPARTY" : AddOBTSByCasePartyID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                                Case "TBLPARTY" : AddOBTSByPartyID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                                Case "TBLCASEPROCESSACTION" : AddOBTSByCaseProcessActionID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                                Case "TBLCASEREOPEN" : AddOBTSByCaseReopenID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                                Case "TBLCASEREARREST" : AddOBTSByCaseRearrestID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
-                            End Select
-                        End While
+                        ' Only the source table name and ID drive routing; the other audit
+                        ' fields are filled but not read again in this method.
+                        Select Case audit.SourceTableName.ToUpper
+                            Case "TBLCASE" : AddOBTSByCaseID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                            Case "TBLCASECHARGE" : AddOBTSByCaseChargeID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                            Case "TBLCASEPARTY" : AddOBTSByCasePartyID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                            Case "TBLPARTY" : AddOBTSByPartyID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                            Case "TBLCASEPROCESSACTION" : AddOBTSByCaseProcessActionID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                            Case "TBLCASEREOPEN" : AddOBTSByCaseReopenID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                            Case "TBLCASEREARREST" : AddOBTSByCaseRearrestID(audit.SourceTableID, fromDate, thruDate, courtTypeCodes)
+                        End Select
+                    End While
 
-                    End Using
                 End Using
+            End Using
 
-                Return True
-            Catch ex As Exception
-                Throw
-            End Try
+            Return True
         Catch ex As Exception
             Throw
         End Try
@@ -788,7 +784,7 @@ Public Class dOBTS
     ''' Builds one item per row, in the reader's order.
     ''' </summary>
     Private Function DataReaderToOBTSs(reader As Database.DataReader) As cOBTSs
-        Dim tobts As cOBTSs = New cOBTSs
+        Dim list As cOBTSs = New cOBTSs
         Dim item As cOBTS = Nothing
 
         Try
@@ -798,10 +794,10 @@ Public Class dOBTS
                 item.CaseChargeID = reader.ReadInt64("CaseChargeID")
                 item.RecordKey = reader.ReadString("RecordKey")
                 item.CreateDate = reader.ReadDateTime("CreateDate")
-                tobts.Add(item)
+                list.Add(item)
             End While
 
-            Return tobts
+            Return list
         Catch ex As Exception
             Throw
         End Try
@@ -814,7 +810,7 @@ Public Class dOBTS
     ''' </summary>
     Public Function CheckIfExists(recordKey As String) As Boolean
         Try
-            Using cmd = [NewSqlCommand](_checkIfOBTSExists)
+            Using cmd = NewSqlCommand(_checkIfOBTSExists)
                 cmd.NewParameter.StringParameter("@recordKey", recordKey)
                 Return (cmd.ExecuteScalarInt64() <> 0)
             End Using

@@ -217,27 +217,27 @@ Public Class frmExport
         End Try
     End Function
     Private Sub InitializeSettings()
-        Dim sO As String = String.Empty
+        Dim sConfigValue As String = String.Empty
         Try
             mCountyCode = bSetting.GetSetting("CountyCode")
             mContributorORI = bSetting.GetSetting("ContributorORI")
             mDefaultExportPath = bSetting.GetSetting("DefaultExportPath")
             mDefaultExportPathOBTS = bSetting.GetSetting("DefaultExportPathOBTS")
-            sO = bConfig.GetValue(Windows.Forms.Application.ExecutablePath, "CourtTypeCodes")
-            If sO.Equals(String.Empty) Then
+            sConfigValue = bConfig.GetValue(Windows.Forms.Application.ExecutablePath, "CourtTypeCodes")
+            If sConfigValue.Equals(String.Empty) Then
                 ' If the config is empty, the default is written back so the file holds it next
                 ' time. The string is passed unchanged to bExportOBTS.
-                sO = "'CF','MO','MM','CJ'"
-                bConfig.SetValue(System.Windows.Forms.Application.ExecutablePath, "CourtTypeCodes", sO)
+                sConfigValue = "'CF','MO','MM','CJ'"
+                bConfig.SetValue(System.Windows.Forms.Application.ExecutablePath, "CourtTypeCodes", sConfigValue)
             End If
-            msCourtTypeCodes = sO
-            sO = bConfig.GetValue(Application.ExecutablePath, "chkSkipLoad")
-            If sO.Equals(String.Empty) Then
-                sO = "False"
-                bConfig.SetValue(Application.ExecutablePath, "chkSkipLoad", sO)
+            msCourtTypeCodes = sConfigValue
+            sConfigValue = bConfig.GetValue(Application.ExecutablePath, "chkSkipLoad")
+            If sConfigValue.Equals(String.Empty) Then
+                sConfigValue = "False"
+                bConfig.SetValue(Application.ExecutablePath, "chkSkipLoad", sConfigValue)
             End If
             ' A value that is not "True" or "False" is treated as False.
-            If Boolean.TryParse(sO, mbSkipLoad) = False Then
+            If Boolean.TryParse(sConfigValue, mbSkipLoad) = False Then
                 mbSkipLoad = False
             End If
             ' The checkbox is shown only when the config value parses as True, so skip-load is a
