@@ -21,7 +21,7 @@ namespace FENRIZA.Shared.ImageManipulation
 
 		#region Private Members
 
-		private string temp = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+		private string imageTempFileName = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
 		/// <summary>
 		/// Converts 300 DPI pixels to PDF points, because 72 / 300 = 0.24. A 1000 px logo becomes
 		/// 240 points.
@@ -35,7 +35,6 @@ namespace FENRIZA.Shared.ImageManipulation
 		private byte[] _imageBytes;
 		Bitmap ImageToReceiveAnnotation { get; set; }
 		System.Drawing.Image OriginalImage;
-		bool OriginalInfoFound = false;
 		#endregion
 
 		#region Public Properties
@@ -131,17 +130,17 @@ namespace FENRIZA.Shared.ImageManipulation
 		{
 			// Image.FromFile keeps the file locked for as long as OriginalImage lives. Dispose
 			// releases the image first and then deletes the file.
-			System.IO.File.WriteAllBytes(temp, imagebytes);
+			System.IO.File.WriteAllBytes(imageTempFileName, imagebytes);
 
-			this.OriginalImage = System.Drawing.Image.FromFile(temp);
+			this.OriginalImage = System.Drawing.Image.FromFile(imageTempFileName);
 			this.TargetVerticalDPI = 300;
 			this.TargetHorizontalDPI = 300;
-			int _whitespace = 0;
-			int _whiteheight = 0;
+			int newWidth = 0;
+			int newHeight = 0;
 			if (this.OriginalImage.HorizontalResolution == 300 && this.OriginalImage.VerticalResolution == 300)
 			{
-				_whitespace = this.OriginalImage.Width;
-				_whiteheight = this.OriginalImage.Height;
+				newWidth = this.OriginalImage.Width;
+				newHeight = this.OriginalImage.Height;
 				fontAdjustment = 1;
 			}
 			else
@@ -154,37 +153,27 @@ namespace FENRIZA.Shared.ImageManipulation
 				decimal heightRatio = (decimal)this.OriginalImage.Height / (decimal)this.OriginalVerticalDPI;
 
 				// calculate the new height and width based on the default inch size of 300 DPI.
-				_whitespace = (int)(widthRatio * 300m);
-				_whiteheight = (int)(heightRatio * 300m);
+				newWidth = (int)(widthRatio * 300m);
+				newHeight = (int)(heightRatio * 300m);
 				// Font scale is the ratio between the original and target vertical DPI. A 600 DPI
 				// scan gives 600 / 300 = 2, so a 12 pt font is drawn at 24 pt.
 				fontAdjustment = OriginalVerticalDPI > TargetVerticalDPI ? (decimal)OriginalVerticalDPI / TargetVerticalDPI : (decimal)TargetVerticalDPI / OriginalVerticalDPI;
 			}
 			// set up a new bitmap that we'll create graphically from the original
-			this.ImageToReceiveAnnotation = new Bitmap(_whitespace, _whiteheight);
+			this.ImageToReceiveAnnotation = new Bitmap(newWidth, newHeight);
 			// Set the resolution to 300DPI..
 			this.ImageToReceiveAnnotation.SetResolution(300, 300);
 			// now we have a working DPI 
 			this.TargetHorizontalDPI = Convert.ToInt32(this.ImageToReceiveAnnotation.HorizontalResolution);
 			this.TargetVerticalDPI = Convert.ToInt32(this.ImageToReceiveAnnotation.VerticalResolution);
-			int origWidthMidPoint = OriginalImage.Width / 2;
-			int origHeightMidPoint = OriginalImage.Height / 2;
-			int targWidthMidPoint = ImageToReceiveAnnotation.Width / 2;
-			int targHeightMidPoint = ImageToReceiveAnnotation.Height / 2;
-			int imageX = 0;
-			int imageY = 0;
-			int centerX = 0;
-			int centerY = 0;
 			Rectangle targetRec = new Rectangle(new Point(0, 0), new Size(ImageToReceiveAnnotation.Width, ImageToReceiveAnnotation.Height));
 			using (System.Drawing.Graphics gfx = System.Drawing.Graphics.FromImage(this.ImageToReceiveAnnotation))
 			{
-				Rectangle imageRec = new Rectangle(new Point(imageX, imageY), new Size(_whitespace, _whiteheight));
-				Rectangle centerRec = new Rectangle(new Point(centerX, centerY), new Size(origWidthMidPoint, origHeightMidPoint));
 				// White fill first, so areas the scaled draw does not cover stay white rather than
 				// transparent.
 				gfx.FillRectangle(Brushes.White, targetRec);
 				gfx.InterpolationMode = InterpolationMode.HighQualityBicubic;
-				gfx.DrawImage(OriginalImage, 0, 0, _whitespace, _whiteheight);
+				gfx.DrawImage(OriginalImage, 0, 0, newWidth, newHeight);
 			}
 		}
 
@@ -453,7 +442,7 @@ namespace FENRIZA.Shared.ImageManipulation
 		{
 			// Holds the top edge of the text area so the logo can be aligned to it after the text
 			// is drawn.
-			var originalLeft = doc.Rect.Top;
+			var originalTop = doc.Rect.Top;
 			var imageWidth = AnnotationImage.Width * Annotation.PDFDPI;
 			var textRect = GetTextRectangle(doc.PageNumber, doc.PageCount, false);
 			// A logo taller than the text vertically centres the text against the logo. For
@@ -464,7 +453,7 @@ namespace FENRIZA.Shared.ImageManipulation
 			if (doc.Rect.Left < imageWidth)
 				doc.Rect.Left = imageWidth + 5;
 			this.AddStyledTextAnnotation(doc, doc.PageNumber, doc.PageCount);
-			doc.Rect.Top = originalLeft;
+			doc.Rect.Top = originalTop;
 			// The logo is always drawn at the left edge, from the saved top downward, at its pixel
 			// size times PDFDPI.
 			doc.Rect.Bottom = doc.Rect.Top - AnnotationImage.Height * Annotation.PDFDPI;
@@ -1294,10 +1283,10 @@ namespace FENRIZA.Shared.ImageManipulation
 
 				// Get Largest Width
 				int largestWidth = 0;
-				foreach (SizeF width in annoTextSize)
+				foreach (SizeF size in annoTextSize)
 				{
-					if (width.Width > largestWidth)
-						largestWidth = System.Convert.ToInt32(width.Width) + 1;
+					if (size.Width > largestWidth)
+						largestWidth = System.Convert.ToInt32(size.Width) + 1;
 				}
 
 				// Total Height
@@ -1310,8 +1299,8 @@ namespace FENRIZA.Shared.ImageManipulation
 				{
 					// Height is shared between lines, with the remainder going one pixel each to
 					// the first lines. For example, 100 px over 3 lines gives 34, 33 and 33.
-					avgHeight = System.Convert.ToInt32(workingHeight / (AnnotationText.Count));
-					extra = workingHeight % (AnnotationText.Count);
+					avgHeight = workingHeight / AnnotationText.Count;
+					extra = workingHeight % AnnotationText.Count;
 				}
 
 				List<Size> blockSizes = new List<Size>();
@@ -1373,10 +1362,10 @@ namespace FENRIZA.Shared.ImageManipulation
 						imageWidth = System.Convert.ToInt32(AnnotationImage.Width * ratio);
 					}
 
-					Size imageRec = new Size(imageWidth, imageHeight);
+					Size annotationImageSize = new Size(imageWidth, imageHeight);
 
 					// The text and logo offsets must use the same sizes, or the two would overlap.
-					int offset = GetTextOffset(working.Size, textLines.Size, imageRec);
+					int offset = GetTextOffset(working.Size, textLines.Size, annotationImageSize);
 
 					using (Graphics g = Graphics.FromImage(working))
 					{
@@ -1389,12 +1378,12 @@ namespace FENRIZA.Shared.ImageManipulation
 					// Removal paints the strip white, so the logo is not drawn back onto it.
 					if (AnnotationImage != null && Mode == AnnotationMode.APPLY)
 					{
-						int offsetIm = GetImageOffset(working.Size, textLines.Size, imageRec);
+						int offsetIm = GetImageOffset(working.Size, textLines.Size, annotationImageSize);
 
 						using (Graphics g = Graphics.FromImage(working))
 						{
 							Point p = new Point(offsetIm, 0);
-							Rectangle rec = new Rectangle(p, imageRec);
+							Rectangle rec = new Rectangle(p, annotationImageSize);
 							g.InterpolationMode = im;
 							g.DrawImage(AnnotationImage, rec);
 						}
@@ -1406,7 +1395,7 @@ namespace FENRIZA.Shared.ImageManipulation
 				int rotate = GetRotation();
 				if (rotate != 0)
 				{
-					working.RotateFlip(GetRoatateFlipEnum(rotate));
+					working.RotateFlip(GetRotateFlipEnum(rotate));
 				}
 
 				using (Graphics g = Graphics.FromImage(text))
@@ -1428,47 +1417,47 @@ namespace FENRIZA.Shared.ImageManipulation
 
 		private int GetRotation()
 		{
-			int rotat = 0;
+			int rotation = 0;
 
 			switch (PageSideToApplyAnnotation)
 			{
 				case PageSide.TOP:
 					if (AnnotationTextDirection == TextDirection.RIGHT_TO_LEFT)
-						rotat = 180;
+						rotation = 180;
 					else
-						rotat = 0;
+						rotation = 0;
 					break;
 				case PageSide.BOTTOM:
 					if (AnnotationTextDirection == TextDirection.RIGHT_TO_LEFT)
-						rotat = 180;
+						rotation = 180;
 					else
-						rotat = 0;
+						rotation = 0;
 					break;
 				case PageSide.LEFT:
 					if (AnnotationTextDirection == TextDirection.BOTTOM_TO_TOP)
-						rotat = 270;
+						rotation = 270;
 					else
-						rotat = 90;
+						rotation = 90;
 					break;
 				case PageSide.RIGHT:
 					if (AnnotationTextDirection == TextDirection.BOTTOM_TO_TOP)
-						rotat = 270;
+						rotation = 270;
 					else
-						rotat = 90;
+						rotation = 90;
 					break;
 				default:
-					rotat = 0;
+					rotation = 0;
 					break;
 			}
 
-			return rotat;
+			return rotation;
 		}
 
-		private System.Drawing.RotateFlipType GetRoatateFlipEnum(int roatate)
+		private System.Drawing.RotateFlipType GetRotateFlipEnum(int rotation)
 		{
 			System.Drawing.RotateFlipType flipType = System.Drawing.RotateFlipType.RotateNoneFlipNone;
 
-			switch (roatate)
+			switch (rotation)
 			{
 				case 90:
 					flipType = System.Drawing.RotateFlipType.Rotate90FlipNone;
@@ -1508,13 +1497,13 @@ namespace FENRIZA.Shared.ImageManipulation
 					break;
 			}
 
-			int totalSpac = TextSize.Width + annotationImageSize.Width + x;
+			int totalSpace = TextSize.Width + annotationImageSize.Width + x;
 
 			// When offset plus text plus logo would overflow the strip, the offset is dropped and
 			// drawing starts at 0.
-			if (totalSpac > imageWidth)
+			if (totalSpace > imageWidth)
 			{
-				totalSpac = totalSpac - x;
+				totalSpace = totalSpace - x;
 				x = 0;
 			}
 
@@ -1552,11 +1541,11 @@ namespace FENRIZA.Shared.ImageManipulation
 					break;
 			}
 
-			int totalSpac = TextSize.Width + annotationImageSize.Width + x;
+			int totalSpace = TextSize.Width + annotationImageSize.Width + x;
 
-			if (totalSpac > imageWidth)
+			if (totalSpace > imageWidth)
 			{
-				totalSpac = totalSpac - x;
+				totalSpace = totalSpace - x;
 				x = 0;
 			}
 
@@ -1722,38 +1711,26 @@ namespace FENRIZA.Shared.ImageManipulation
 		{
 			decimal imageHeight = 0;
 			decimal textBlockHeight = 0;
-			int resolution = DetermineResolution();
 			if (AnnotationImage != null)
 			{
-				imageHeight = (decimal)AnnotationImage.Height;
+				imageHeight = AnnotationImage.Height;
 			}
 
 			int fontSize = System.Convert.ToInt32(AnnotationFontSize * fontAdjustment);
-			int testFontSize = 0;
+			int lineHeight = 0;
 			using (Graphics g = Graphics.FromImage(ImageToReceiveAnnotation))
 			{
 				// Line height is measured on "dd" at the scaled font. Each line gets 4 px extra,
 				// and the strip is the larger of text and logo height plus 1. For example, a 50 px
 				// line over 2 lines gives (50 + 4) × 2 + 1 = 109.
 				using (Font newFont = new Font(AnnotationFontName, fontSize, FontStyle.Bold, GraphicsUnit.Point))
-					testFontSize = (int)g.MeasureString("dd", newFont).Height;
+					lineHeight = (int)g.MeasureString("dd", newFont).Height;
 			}
 
-			textBlockHeight = (testFontSize + 4) * AnnotationText.Count;
+			textBlockHeight = (lineHeight + 4) * AnnotationText.Count;
 			return System.Convert.ToInt32((Math.Max(imageHeight, textBlockHeight))) + 1;
 		}
 
-		private int DetermineResolution()
-		{
-			int whiteSpace = 0;
-
-			if (PageSideToApplyAnnotation == PageSide.TOP || PageSideToApplyAnnotation == PageSide.BOTTOM)
-				whiteSpace = TargetVerticalDPI;
-			else
-				whiteSpace = TargetHorizontalDPI;
-
-			return (whiteSpace);
-		}
 		#endregion
 
 		#region IDisposable Members
@@ -1784,7 +1761,7 @@ namespace FENRIZA.Shared.ImageManipulation
 			}
 			try
 			{
-				System.IO.File.Delete(this.temp);
+				System.IO.File.Delete(this.imageTempFileName);
 			}
 			catch { }
 			try
