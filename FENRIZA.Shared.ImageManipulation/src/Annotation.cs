@@ -56,7 +56,6 @@ namespace FENRIZA.Shared.ImageManipulation
 		int XLoc { get; set; }
 		int YLoc { get; set; }
 		int TargetVerticalDPI { get; set; }
-		int TargetHorizontalDPI { get; set; }
 		int OriginalVerticalDPI { get; set; }
 		int OriginalHorizontalDPI { get; set; }
 		int annotationHeight_DPI { get; set; }
@@ -134,7 +133,6 @@ namespace FENRIZA.Shared.ImageManipulation
 
 			this.OriginalImage = System.Drawing.Image.FromFile(imageTempFileName);
 			this.TargetVerticalDPI = 300;
-			this.TargetHorizontalDPI = 300;
 			int newWidth = 0;
 			int newHeight = 0;
 			if (this.OriginalImage.HorizontalResolution == 300 && this.OriginalImage.VerticalResolution == 300)
@@ -164,7 +162,6 @@ namespace FENRIZA.Shared.ImageManipulation
 			// Set the resolution to 300DPI..
 			this.ImageToReceiveAnnotation.SetResolution(300, 300);
 			// now we have a working DPI 
-			this.TargetHorizontalDPI = Convert.ToInt32(this.ImageToReceiveAnnotation.HorizontalResolution);
 			this.TargetVerticalDPI = Convert.ToInt32(this.ImageToReceiveAnnotation.VerticalResolution);
 			Rectangle targetRec = new Rectangle(new Point(0, 0), new Size(ImageToReceiveAnnotation.Width, ImageToReceiveAnnotation.Height));
 			using (System.Drawing.Graphics gfx = System.Drawing.Graphics.FromImage(this.ImageToReceiveAnnotation))
